@@ -66,47 +66,40 @@ Public Class StartParaTests
         Assert.Equal("first", oPara.getWebuserId())
     End Sub
 
+    ' The form of getEmp, getDep and getWebUser: they fill the entity or set it to Nothing.
+    Private Delegate Sub ReadInto(ByRef oEntity As Object)
+
     ' Stores twice, reads back into a fresh entity, then reads again with no row left.
     Private Shared Sub CheckRoundTrip(ByVal sKey As String, ByVal store As Action(Of Entity),
-                                      ByVal read As Func(Of Object, Object), ByVal table As Func(Of DataTable))
+                                      ByVal read As ReadInto, ByVal table As Func(Of DataTable))
         store(New Entity With {.keyField = sKey, .id = "1", .name = "first"})
         store(New Entity With {.keyField = sKey, .id = "2", .name = "second"})
         Assert.Equal(1, table().Rows.Count)
-        Dim oRead As Entity = read(New Entity With {.keyField = sKey})
+        Dim oRead As Object = New Entity With {.keyField = sKey}
+        read(oRead)
         Assert.Equal("2", oRead.id)
         Assert.Equal("second", oRead.name)
         table().Rows.Clear()
-        Assert.Null(read(New Entity With {.keyField = sKey}))
+        read(oRead)
+        Assert.Null(oRead)
     End Sub
 
     <Fact>
     Public Sub EmpRoundTrip()
         Dim oPara As New StartPara
-        CheckRoundTrip("id", AddressOf oPara.EmpToDataTable,
-                       Function(oEmp)
-                           oPara.getEmp(oEmp)
-                           Return oEmp
-                       End Function, Function() oPara.Emp)
+        CheckRoundTrip("id", AddressOf oPara.EmpToDataTable, AddressOf oPara.getEmp, Function() oPara.Emp)
     End Sub
 
     <Fact>
     Public Sub DepRoundTrip()
         Dim oPara As New StartPara
-        CheckRoundTrip("flno", AddressOf oPara.DepToDataTable,
-                       Function(oDep)
-                           oPara.getDep(oDep)
-                           Return oDep
-                       End Function, Function() oPara.Dep)
+        CheckRoundTrip("flno", AddressOf oPara.DepToDataTable, AddressOf oPara.getDep, Function() oPara.Dep)
     End Sub
 
     <Fact>
     Public Sub WebuserRoundTrip()
         Dim oPara As New StartPara
-        CheckRoundTrip("userid", AddressOf oPara.WebuserToDataTable,
-                       Function(oWebuser)
-                           oPara.getWebUser(oWebuser)
-                           Return oWebuser
-                       End Function, Function() oPara.webuser)
+        CheckRoundTrip("userid", AddressOf oPara.WebuserToDataTable, AddressOf oPara.getWebUser, Function() oPara.webuser)
     End Sub
 
     <Fact>
