@@ -120,7 +120,6 @@ Public Class StartPara
 
 
     Public Sub deleteSendPara()
-        Dim oPara As StartPara = Nothing
         ' The file name is fixed, so every caller deletes the same file in the user's TEMP
         ' folder.
         Dim sFile As String = Environment.GetEnvironmentVariable("TEMP") + "\meTCFA9-abec-cb09eaf19a17.tmp"
